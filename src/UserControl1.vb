@@ -10,7 +10,7 @@ Public Class UserControl1
     Inherits UserControl
 
     Private ReadOnly TextBox1 As New TextBox With {.Dock = DockStyle.Top}
-    Private WithEvents Button1 As New Button With {.Text = "作成", .Dock = DockStyle.Top}
+    Private WithEvents Button1 As New Button With {.Text = "作成", .Dock = DockStyle.Top, .AutoSize = True}
 
     Public Sub New()
         Controls.Add(Button1)
