@@ -519,7 +519,7 @@ Public Class CadCommands
             Dim ent As Entity = trans.GetObject(res.ObjectId, OpenMode.ForRead)
             ed.WriteMessage(ent.GetRXClass.Name)
             trans.Commit()
-        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+        Catch ex As System.Exception
             MsgBox(ex.ToString)
         Finally
             trans.Dispose()
@@ -552,7 +552,7 @@ Public Class CadCommands
             End If
 
             trans.Commit()
-        Catch ex As Exception
+        Catch ex As System.Exception
             MsgBox(ex.ToString)
         Finally
             trans.Dispose()
@@ -581,7 +581,7 @@ Public Class CadCommands
             End If
 
             trans.Commit()
-        Catch ex As Exception
+        Catch ex As System.Exception
             MsgBox(ex.ToString)
         Finally
             trans.Dispose()
@@ -1030,7 +1030,7 @@ Public Class CadCommands
             ent.Color = Color.FromRgb(255, 0, 0)
             trans.Commit()
 
-        Catch ex As Exception
+        Catch ex As System.Exception
             ' 例外をキャッチしてダイアログボックスを表示
             MsgBox(ex.ToString)
         Finally
@@ -1278,7 +1278,7 @@ Public Class CadCommands
             ' トランザクションコミット
             tr.Commit()
 
-        Catch ex As Exception
+        Catch ex As System.Exception
             ed.WriteMessage(vbCrLf & ex.ToString)
         Finally
             ' 終了処理

@@ -33,7 +33,8 @@ Public Class DrawingTests
         Dim circle As Circle = NewCircle()
         Run("OldChangeColor", circle.ObjectId.ToString())
         Assert.Equal(1, circle.ColorIndex)
-        Assert.Contains("オブジェクト未選択", Run("ChangeColor", ""))
+        Run("ChangeColor", "")
+        Assert.Contains("オブジェクト未選択", Messages())
         Assert.Equal(1, circle.ColorIndex)
         Run("ChangeColor", circle.ObjectId.ToString())
         Assert.Equal({ColorMethod.ByColor, 255, 0, 0}, {circle.Color.ColorMethod, circle.Color.Red, circle.Color.Green, circle.Color.Blue})
@@ -57,6 +58,10 @@ Public Class DrawingTests
         For Each name As String In {"CheckCircle", "CheckCircle2"}
             Assert.Contains("円の半径は 50", Run(name, circle))
             Assert.Contains("円ではありません", Run(name, line))
+        Next
+        For Each name As String In {"CheckClass", "CheckCircle", "CheckCircle2"}
+            Run(name, "")
+            Assert.Contains("オブジェクト未選択", Messages())
         Next
     End Sub
 
@@ -110,5 +115,7 @@ Public Class DrawingTests
         Assert.Contains("0 は入力できません。", output)
         Assert.Contains("1001 = トレーニング" & vbCrLf & "1002 = {" & vbCrLf & "1000 = 山田 太郎" & vbCrLf & "1040 = 170" & vbCrLf & "1070 = 30" & vbCrLf & "1002 = }", output)
         Assert.Contains("トレーニング 拡張エンティティ データは付加されていません", output)
+        ' A cancelled prompt is shown by the command itself, on a new line.
+        Assert.Contains(vbCrLf & "System.Exception: 不正な氏名", Run("AddXData", circle))
     End Sub
 End Class

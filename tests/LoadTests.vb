@@ -17,11 +17,4 @@ Public Class LoadTests
         Assert.Equal("", Run("NameSpace1", "NameSpace2").Replace("コマンド: ", "").Trim())
         Assert.Equal(before, ModelSpace().Count)
     End Sub
-
-    <Fact>
-    Public Sub AnExceptionLeavingACommandIsPrintedAndTheCommandLineGoesOn()
-        Dim output As String = Run("CheckClass", "", "Hello")
-        Assert.Contains("オブジェクト未選択", output)
-        Assert.Contains("Hello World!", output)
-    End Sub
 End Class
