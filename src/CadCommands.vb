@@ -82,13 +82,13 @@ Public Class CadCommands
 
             ' シンボルテーブルを開く
             Dim blockTbl As BlockTable = doc.BlockTableId.Open(OpenMode.ForWrite)
-            Dim btr As ObjectId = blockTbl(BlockTableRecord.ModelSpace)
+            Dim modelId As ObjectId = blockTbl(BlockTableRecord.ModelSpace)
             ' The table is closed as soon as the model space id is read. Every object opened with
             ' Open must be closed by hand, because no transaction owns it.
             blockTbl.Close()
 
             ' モデル空間を開く
-            Dim model As BlockTableRecord = btr.Open(OpenMode.ForWrite)
+            Dim model As BlockTableRecord = modelId.Open(OpenMode.ForWrite)
 
             ' ラインオブジェクトを作成して モデル空間に追加
             Dim stp As New Point3d(0.0, 0.0, 0.0)
@@ -118,11 +118,11 @@ Public Class CadCommands
 
             ' シンボルテーブルを開く
             Dim blockTbl As BlockTable = doc.BlockTableId.Open(OpenMode.ForWrite)
-            Dim btr As ObjectId = blockTbl(BlockTableRecord.ModelSpace)
+            Dim modelId As ObjectId = blockTbl(BlockTableRecord.ModelSpace)
             blockTbl.Close()
 
             ' モデル空間を開く
-            Dim model As BlockTableRecord = btr.Open(OpenMode.ForWrite)
+            Dim model As BlockTableRecord = modelId.Open(OpenMode.ForWrite)
 
             ' ラインオブジェクトを作成して モデル空間に追加
             Dim stp As New Point3d(0.0, 0.0, 0.0)
@@ -280,13 +280,13 @@ Public Class CadCommands
         ' オプション1、オプション2、オプション3の３択
         Dim prompt As String
         prompt = vbCrLf & "数値を入力[オプション1(O)/オプション2(P)/オプション3(T)]"
-        Dim override As String
+        Dim globalKeywords As String
         ' Global keywords are separated by spaces. The capital letter in each is the shortcut
         ' typed at the prompt: Option1 takes O, oPtion2 takes P and opTion3 takes T. These match
         ' the letters shown in brackets in the prompt.
-        override = "Option1 oPtion2 opTion3"
+        globalKeywords = "Option1 oPtion2 opTion3"
 
-        Dim prIntOP1 As New PromptIntegerOptions(prompt, override)
+        Dim prIntOP1 As New PromptIntegerOptions(prompt, globalKeywords)
         ' The default keyword must be one of the keywords above.
         prIntOP1.Keywords.Default = "Option1"
 
@@ -388,8 +388,8 @@ Public Class CadCommands
             Dim br As New BlockReference(pt, btr.ObjectId)
 
             ' BlockReference を BlockTableRecord に追加
-            Dim btrBand As BlockTableRecord = tr.GetObject(tbl(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
-            btrBand.AppendEntity(br)
+            Dim model As BlockTableRecord = tr.GetObject(tbl(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
+            model.AppendEntity(br)
             tr.AddNewlyCreatedDBObject(br, True)
 
             ' トランザクション終了
@@ -704,8 +704,8 @@ Public Class CadCommands
             Dim br As New BlockReference(pt, btr.ObjectId)
 
             ' BlockReference を BlockTableRecord に追加
-            Dim btrBand As BlockTableRecord = tr.GetObject(tbl(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
-            btrBand.AppendEntity(br)
+            Dim model As BlockTableRecord = tr.GetObject(tbl(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
+            model.AppendEntity(br)
             tr.AddNewlyCreatedDBObject(br, True)
 
             ' トランザクション終了
@@ -759,11 +759,11 @@ Public Class CadCommands
             newXRec.Data = res
 
             ' 拡張ディクショナリへXRecord追加
-            Dim xDicrionary As DBDictionary = tr.GetObject(layerID, OpenMode.ForWrite)
+            Dim xDictionary As DBDictionary = tr.GetObject(layerID, OpenMode.ForWrite)
             ' SetAt gives the Xrecord its owner and id before it is registered with the
             ' transaction. An existing entry under the same key is replaced, so running the
             ' command twice still leaves one record.
-            xDicrionary.SetAt("トレーニング", newXRec)
+            xDictionary.SetAt("トレーニング", newXRec)
 
             ' トランザクションへ追加報告
             tr.AddNewlyCreatedDBObject(newXRec, True)
