@@ -607,7 +607,6 @@ Public Class CadCommands
                 ltr.Name = "新画層"
                 tbl.Add(ltr)
                 tr.AddNewlyCreatedDBObject(ltr, True)
-                Dim lid As ObjectId = ltr.ObjectId
 
                 MsgBox("新画層を新規に作成しました")
             Else
@@ -1319,9 +1318,6 @@ Public Class CadCommands
             If IsNothing(rb) = False Then
                 Dim tv As TypedValue
                 For Each tv In rb
-                    ' オブジェクトの型を取得
-                    Dim ty As String = tv.GetType().ToString()
-
                     ' 拡張エンティティデータの内容を表示
                     ed.WriteMessage(vbCrLf & tv.TypeCode.ToString & " = " & tv.Value.ToString)
                 Next
