@@ -91,7 +91,7 @@ Public Class CadCommands
             Dim model As BlockTableRecord = modelId.Open(OpenMode.ForWrite)
 
             ' ラインオブジェクトを作成して モデル空間に追加
-            Dim stp As New Point3d(0.0, 0.0, 0.0)
+            Dim stp As Point3d = Point3d.Origin
             Dim enp As New Point3d(100, 100, 0.0)
             Dim lineObj As New Line(stp, enp)
             model.AppendEntity(lineObj)
@@ -125,7 +125,7 @@ Public Class CadCommands
             Dim model As BlockTableRecord = modelId.Open(OpenMode.ForWrite)
 
             ' ラインオブジェクトを作成して モデル空間に追加
-            Dim stp As New Point3d(0.0, 0.0, 0.0)
+            Dim stp As Point3d = Point3d.Origin
             Dim enp As New Point3d(100, 100, 0.0)
             Dim lineObj As New Line(stp, enp)
             model.AppendEntity(lineObj)
@@ -157,7 +157,7 @@ Public Class CadCommands
         Try
 
             ' ライン オブジェクトを新規に作成
-            Dim stp As New Point3d(0.0, 0.0, 0.0)
+            Dim stp As Point3d = Point3d.Origin
             Dim enp As New Point3d(100, 100, 0.0)
             Dim lineObj As New Line(stp, enp)
 
@@ -190,7 +190,7 @@ Public Class CadCommands
             Try
 
                 ' ライン オブジェクトを新規に作成
-                Dim stp As New Point3d(0.0, 0.0, 0.0)
+                Dim stp As Point3d = Point3d.Origin
                 Dim enp As New Point3d(100, 100, 0.0)
                 Dim lineObj As New Line(stp, enp)
 
@@ -915,10 +915,9 @@ Public Class CadCommands
         Try
             ' 円オブジェクトを新規に作成
             Dim center As New Point3d(50, 50, 0)
-            Dim normal As New Vector3d(0, 0, 1)
             Dim acCirc As New Circle()
             acCirc.Center = center
-            acCirc.Normal = normal
+            acCirc.Normal = Vector3d.ZAxis
             acCirc.Radius = 50
 
             ' モデル空間にエンティティを追加
@@ -980,7 +979,7 @@ Public Class CadCommands
             ' 円オブジェクトを新規に作成
             Dim acCirc As New Circle()
             acCirc.Center = resCenterPt.Value ' 中心点
-            acCirc.Normal = New Vector3d(0.0, 0.0, 1.0)
+            acCirc.Normal = Vector3d.ZAxis
             acCirc.Radius = resRadius.Value ' 半径
 
             ' モデル空間にエンティティを追加
@@ -1124,7 +1123,7 @@ Public Class CadCommands
             If resRadius.Status <> PromptStatus.OK Then Return
 
             ' 円オブジェクトを新規に作成
-            Dim acCirc As New Circle(resCenterPt.Value, New Vector3d(0.0, 0.0, 1.0), resRadius.Value)
+            Dim acCirc As New Circle(resCenterPt.Value, Vector3d.ZAxis, resRadius.Value)
             ' The layer is set before appending, so the circle is created directly on トレーニング.
             acCirc.LayerId = idLayer ' 作成した円を"トレーニング画層"に所有させる
 
