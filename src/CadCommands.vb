@@ -1259,13 +1259,13 @@ Public Class CadCommands
                 Dim ratr As New RegAppTableRecord()
                 ratr.Name = "トレーニング"
                 rat.Add(ratr)
-                ' The XData must start with the registered application name, and the "{" and "}"
-                ' control strings must pair. Assigning it replaces what this application held on
-                ' the entity.
                 tr.AddNewlyCreatedDBObject(ratr, True)
             End If
 
             ' トレーニング拡張エンティティデータ作成
+            ' The XData must start with the registered application name, and the "{" and "}"
+            ' control strings must pair. Assigning it replaces what this application held on
+            ' the entity.
             ent.XData = New ResultBuffer(New TypedValue(CInt(DxfCode.ExtendedDataRegAppName), "トレーニング"),
                                          New TypedValue(CInt(DxfCode.ExtendedDataControlString), "{"),
                                          New TypedValue(CInt(DxfCode.ExtendedDataAsciiString), resStr.StringResult), ' 氏名
